@@ -2,7 +2,7 @@ Module MainModule
 
     Sub Main()
         Dim cnt As Integer
-        Dim sTempRoot As String ' only set when a PROGRAMDATA path can be found
+        Dim sProgramData As String ' only set when a PROGRAMDATA path can be found
         Dim sInstallDir As String
         Dim sWINDIR As String
         Dim sRegName As String
@@ -16,16 +16,16 @@ Module MainModule
         sInstallDir = My.Application.Info.DirectoryPath
         ' When PROGRAMDATA is unset, the INI goes to the WINDIR path instead and no folders are
         ' created.
-        sTempRoot = Environment.GetEnvironmentVariable("PROGRAMDATA")
+        sProgramData = Environment.GetEnvironmentVariable("PROGRAMDATA")
         sWINDIR = Environment.GetEnvironmentVariable("WINDIR")
 
         ' Find the os-dependant path to Snip.INI
-        If (Not sTempRoot Is Nothing) Then
+        If (Not sProgramData Is Nothing) Then
             Dim sAnyUserApp As String
             Dim sAnyUserAppSnip As String
 
-            sAnyUserApp = sTempRoot + "\PELNELIN"
-            sAnyUserAppSnip = sTempRoot + "\PELNELIN\Snip38"
+            sAnyUserApp = sProgramData + "\PELNELIN"
+            sAnyUserAppSnip = sProgramData + "\PELNELIN\Snip38"
 
             If Not My.Computer.FileSystem.DirectoryExists(sAnyUserApp) Then
                 My.Computer.FileSystem.CreateDirectory(sAnyUserApp)
